@@ -78,10 +78,8 @@ Public Class ValvaLia
             Precision = Helper.GetPrecision4FormatFnc(S.Precision)
             Precession4Qty = Helper.GetPrecision4XtraReportQty(Con, False, Print_StoreCode)
 
-            ' The header lookup keys the date as "fDate", while the detail lookup below uses
-            ' "gDate" for the same value.
             ParamTable = New Hashtable()
-            ParamTable.Add("fDate", Print_TransactionDate)
+            ParamTable.Add("gDate", Print_TransactionDate)
             ParamTable.Add("gNumber", Print_TransactionNumber)
             ParamTable.Add("FSCode", Print_FromStoreCode)
             ParamTable.Add("SCode", Print_StoreCode)
@@ -349,7 +347,7 @@ Public Class ValvaLia
             Print_TransactionSeries = Value
         End Set
     End Property
-    Public Property FromStoreCode() As Integer
+    Public Property FromStoreCode() As Integer Implements Interfaces.ITIPrint.FromStoreCode
         Get
             Return Print_FromStoreCode
         End Get
