@@ -110,8 +110,8 @@ Public Class ValvaLia
             StoreNode = StoreXML.DocumentElement.SelectSingleNode("//StoreDetails/Store")
 
             ' The brand name is preferred for the receiving store, with the plain store name
-            ' as the fallback.
-            If StoreNode.Attributes("StoreBrandName").Value IsNot Nothing Then
+            ' as the fallback when the brand name is missing or empty.
+            If StoreNode.Attributes("StoreBrandName") IsNot Nothing AndAlso StoreNode.Attributes("StoreBrandName").Value <> "" Then
                 CurBrandStoreName = StoreNode.Attributes("StoreBrandName").Value
             Else
                 CurBrandStoreName = StoreNode.Attributes("StoreName").Value
@@ -169,9 +169,13 @@ Public Class ValvaLia
             End If
             FromStoreAddress.Append(FromStoreNode.Attributes("CityName").Value & " - " & FromStoreNode.Attributes("Pincode").Value & vbCrLf)
 
-            ' The sending store shows its brand name with no fallback, and its e-mail and
-            ' phone are not printed.
-            RptTI.lblSupplierName.Text = FromStoreNode.Attributes("StoreBrandName").Value
+            ' The sending store shows its brand name with the same fallback, and its e-mail
+            ' and phone are not printed.
+            If FromStoreNode.Attributes("StoreBrandName") IsNot Nothing AndAlso FromStoreNode.Attributes("StoreBrandName").Value <> "" Then
+                RptTI.lblSupplierName.Text = FromStoreNode.Attributes("StoreBrandName").Value
+            Else
+                RptTI.lblSupplierName.Text = FromStoreNode.Attributes("StoreName").Value
+            End If
             RptTI.lblSupAddress.Text = FromStoreAddress.ToString()
             ' With an empty TIN the label keeps its design-time text.
             If FromStoreNode.Attributes("TINNumber").Value <> "" Then
@@ -240,7 +244,9 @@ Public Class ValvaLia
             ' TotAmount sums ItemCost times Quantity, but TotMRP adds MRP once per row without
             ' Quantity. Example: rows (cost 10, qty 3, MRP 15) and (cost 2.5, qty 4, MRP 4)
             ' give TotAmount 40 and TotMRP 19. A DBNull in any of these columns throws and
-            ' aborts the print.
+            ' aborts the print. Both start from zero on each CreatePrint.
+            TotAmount = 0
+            TotMRP = 0
             For Each dr As Object In DS.Tables(0).Rows
                 TotAmount = TotAmount + (dr("ItemCost") * dr("Quantity"))
                 TotMRP = TotMRP + dr("MRP")

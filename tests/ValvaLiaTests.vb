@@ -1,5 +1,7 @@
 Imports Fennoren.Shopaid.Interfaces
+Imports Fennoren.Web.Help
 Imports Fennoren.Web.Interfaces
+Imports Npgsql
 Imports Xunit
 
 ''' <summary>Runs against the sample database that src/App_Data/schema.sql loads.</summary>
@@ -39,6 +41,29 @@ Public Class ValvaLiaTests
         Assert.Equal("139.00", Rpt.lblTotMRP.Text)
         Dim Lines As DataTable = CType(Rpt.DataSource, DataSet).Tables(Rpt.DataMember)
         Assert.Equal({30.75, 10.0, 199.98}, Lines.Rows.Cast(Of DataRow)().Select(Function(Row) CDbl(Row("Amt"))))
+    End Sub
+
+    <Fact>
+    Public Sub StoresWithoutBrandNamePrintTheirStoreNames()
+        SetBrandNames("", "")
+        Try
+            Dim Rpt As TIPrint4SelteRia = PageTransfer(1, 3).CreatePrint()
+            Assert.Equal("Anna Nagar Store", Rpt.lblStoreBrandName.Text)
+            Assert.Equal("For Anna Nagar Store", Rpt.lblStoreBrandNameFooter.Text)
+            Assert.Equal("Central Warehouse", Rpt.lblSupplierName.Text)
+        Finally
+            SetBrandNames("Fennoren Central", "Fennoren Anna Nagar")
+        End Try
+    End Sub
+
+    Private Shared Sub SetBrandNames(ByVal Central As String, ByVal AnnaNagar As String)
+        Using Con As New NpgsqlConnection(Helper.GetConnection().ConnectionString)
+            Con.Open()
+            Dim Cmd As New NpgsqlCommand("UPDATE Store SET StoreBrandName = CASE StoreCode WHEN 1 THEN @Central ELSE @AnnaNagar END", Con)
+            Cmd.Parameters.AddWithValue("Central", Central)
+            Cmd.Parameters.AddWithValue("AnnaNagar", AnnaNagar)
+            Cmd.ExecuteNonQuery()
+        End Using
     End Sub
 
     <Fact>
