@@ -57,7 +57,7 @@ Public Class ValvaLiaTests
     End Sub
 
     Private Shared Sub SetBrandNames(ByVal Central As String, ByVal AnnaNagar As String)
-        Using Con As New NpgsqlConnection(Helper.GetConnection().ConnectionString)
+        Using Con As NpgsqlConnection = Helper.GetConnection()
             Con.Open()
             Dim Cmd As New NpgsqlCommand("UPDATE Store SET StoreBrandName = CASE StoreCode WHEN 1 THEN @Central ELSE @AnnaNagar END", Con)
             Cmd.Parameters.AddWithValue("Central", Central)
