@@ -55,12 +55,12 @@ Public Class ValvaLia
     Dim FromStoreDetails As String
 
     Dim Precision As String
-    Dim Precession4Qty As String
+    Dim Precision4Qty As String
 
     Dim S As Store
 
-    Dim Precison4XRpt As String
-    Dim Precison4Trans As String
+    Dim Precision4XRpt As String
+    Dim Precision4Trans As String
 
     ''' <summary>
     ''' Order matters: the connection must be open before the store and precision lookups, and
@@ -76,7 +76,7 @@ Public Class ValvaLia
 
             S = New Store("StoreCode = " & Print_StoreCode, Con)
             Precision = Helper.GetPrecision4FormatFnc(S.Precision)
-            Precession4Qty = Helper.GetPrecision4XtraReportQty(Con, False, Print_StoreCode)
+            Precision4Qty = Helper.GetPrecision4XtraReportQty(Con, False, Print_StoreCode)
 
             ParamTable = New Hashtable()
             ParamTable.Add("gDate", Print_TransactionDate)
@@ -258,7 +258,7 @@ Public Class ValvaLia
                 dr("Amt") = String.Format("{0:F2}", CDbl(dr("ItemCost")) * CDbl(dr("Quantity")))
             Next
 
-            Precison4XRpt = Helper.GetPrecision4Reports()
+            Precision4XRpt = Helper.GetPrecision4Reports()
 
             ' DataMember and every binding path use "ProductDetail", so the procedure's first
             ' table must carry that name. The Amt column was added to Tables(0) and is bound
@@ -273,7 +273,7 @@ Public Class ValvaLia
             RptTI.CellPrice.DataBindings.Add("Text", DS, "ProductDetail.ItemCost")
             ' Only Amount takes the report precision format; the other cells print values as
             ' returned.
-            RptTI.cellAmount.DataBindings.Add("Text", DS, "ProductDetail.Amt", Precison4XRpt)
+            RptTI.cellAmount.DataBindings.Add("Text", DS, "ProductDetail.Amt", Precision4XRpt)
             RptTI.cellMRP.DataBindings.Add("Text", DS, "ProductDetail.MRP")
             ' "FIXED" prints two decimals with no thousands separator, so 1234.5 becomes
             ' "1234.50".
