@@ -36,7 +36,7 @@ Public Class ValvaLia
     Dim Header As String
     Dim Detail As String
     Dim HeaderXML As XmlDocument
-    Dim TOHeaderNode As XmlNode
+    Dim TIHeaderNode As XmlNode
     Dim StoreAddress As StringBuilder
     Dim FromStoreAddress As StringBuilder
     Dim SR As StringReader
@@ -201,22 +201,22 @@ Public Class ValvaLia
                 Throw New ApplicationException("No Records")
             End If
 
-            TOHeaderNode = HeaderXML.DocumentElement.SelectSingleNode("//TransferInCopy/TransferIn")
+            TIHeaderNode = HeaderXML.DocumentElement.SelectSingleNode("//TransferInCopy/TransferIn")
 
             ' Each header attribute is optional; a missing one leaves that cell with its
             ' design-time text.
-            If Not TOHeaderNode.Attributes("TransferInDate") Is Nothing Then
-                RptTI.cellGRNDate.Text = TOHeaderNode.Attributes("TransferInDate").Value
+            If Not TIHeaderNode.Attributes("TransferInDate") Is Nothing Then
+                RptTI.cellGRNDate.Text = TIHeaderNode.Attributes("TransferInDate").Value
             End If
-            If Not TOHeaderNode.Attributes("TransferInNumber") Is Nothing Then
-                RptTI.lblGRNno.Text = TOHeaderNode.Attributes("TransferInNumber").Value
+            If Not TIHeaderNode.Attributes("TransferInNumber") Is Nothing Then
+                RptTI.lblGRNno.Text = TIHeaderNode.Attributes("TransferInNumber").Value
             End If
-            If Not TOHeaderNode.Attributes("NetQuantity") Is Nothing Then
-                RptTI.cellTotalQty.Text = Format(TOHeaderNode.Attributes("NetQuantity").Value, "FIXED")
+            If Not TIHeaderNode.Attributes("NetQuantity") Is Nothing Then
+                RptTI.cellTotalQty.Text = Format(TIHeaderNode.Attributes("NetQuantity").Value, "FIXED")
             End If
 
-            If Not TOHeaderNode.Attributes("Remarks") Is Nothing Then
-                RptTI.lblRemarks.Text = TOHeaderNode.Attributes("Remarks").Value
+            If Not TIHeaderNode.Attributes("Remarks") Is Nothing Then
+                RptTI.lblRemarks.Text = TIHeaderNode.Attributes("Remarks").Value
             End If
 
         Catch ex As Exception
