@@ -227,7 +227,6 @@ Public Class ValvaLia
 
     Sub GetDetailsInformation()
         Try
-            Dim Amount As Double = 0.0
             ParamTable = New Hashtable()
             ParamTable.Add("gDate", Print_TransactionDate)
             ParamTable.Add("gNumber", Print_TransactionNumber)
